@@ -1,4 +1,4 @@
-Module ModH0318MH_Main
+Partial Module ModH0318MH_Main
 
     '<summary>
     '指定件数ごとに分割して返す

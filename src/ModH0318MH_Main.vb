@@ -7,7 +7,7 @@ Imports GrapeCity.ActiveReports.Document
 Imports Microsoft.VisualBasic.FileIO
 
 
-Module ModH0318MH_Main
+Partial Module ModH0318MH_Main
 
     Public gstrVER As String = "" 'Ver5.00 追加(ヘッダー部表示用) 2012/09/15
     Public gstrPGMID As String = "H0318MH"

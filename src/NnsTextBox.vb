@@ -1,0 +1,48 @@
+Namespace NnsTextBox
+
+    ''' <summary>
+    ''' 数値入力テキストボックス：離れる時に値（"," "/" ":" を除く）を検査し、書式で表示する
+    ''' </summary>
+    Public Class NnsTextBox
+        Inherits TextBox
+
+        Public Property NnsDecimal As Integer           '小数桁数
+        Public Property NnsFormat As String = ""        '表示書式
+        Public Property NnsMinValue As Decimal?         '最小値（HasValue の時のみ検査）
+        Public Property NnsMaxValue As Decimal?         '最大値（HasValue の時のみ検査）
+        Public Property NnsMsg As String = ""           'エラーメッセージ（表示は画面側）
+
+        Public Event NnsErrorChanged As EventHandler
+
+        Private mblnError As Boolean
+
+        ''' <summary>True:入力エラー中</summary>
+        Public ReadOnly Property NnsError As Boolean
+            Get
+                Return mblnError
+            End Get
+        End Property
+
+        Protected Overrides Sub OnLeave(e As EventArgs)
+            Dim blnErr As Boolean = False
+            Dim decVal As Decimal
+            If Trim(Text) <> "" Then
+                Dim strVal = Trim(Replace(Replace(Replace(Text, ",", ""), "/", ""), ":", ""))
+                blnErr = Not Decimal.TryParse(strVal, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture, decVal) _
+                    OrElse (NnsMinValue.HasValue AndAlso decVal < NnsMinValue.Value) _
+                    OrElse (NnsMaxValue.HasValue AndAlso decVal > NnsMaxValue.Value)
+                If Not blnErr AndAlso NnsFormat <> "" Then
+                    Text = Math.Round(decVal, NnsDecimal, MidpointRounding.AwayFromZero).ToString(NnsFormat)
+                End If
+            End If
+            If blnErr <> mblnError Then
+                mblnError = blnErr
+                BackColor = If(blnErr, Color.Pink, Color.Empty)
+                RaiseEvent NnsErrorChanged(Me, EventArgs.Empty)
+            End If
+            MyBase.OnLeave(e)
+        End Sub
+
+    End Class
+
+End Namespace
