@@ -5,5 +5,5 @@ $DB -e 'DROP DATABASE IF EXISTS H0318MH; DROP USER IF EXISTS h0318mh@localhost, 
 load_db
 dotnet build "$ROOT/tests/H0318MH.Tests.vbproj" -nologo -v q
 OUT="$ROOT/tests/bin/Debug/net48"
-cp "$HOME"/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe* "$OUT"/
+cp -n "$HOME"/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/* "$OUT"/
 mono "$OUT/xunit.console.exe" "$OUT/H0318MH.Tests.dll" -noshadow -noappdomain -parallel none "$@"

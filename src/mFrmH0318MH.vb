@@ -172,6 +172,7 @@ Public Class mFrmH0318MH
         '
         ' 画面定義XML読込
         Call subXml_画面定義_Read()
+        If IsDisposed Then Exit Sub     ' closed: the definition is not to specification
         '
         'システム情報
         Call gobjSystm.subシステム_Clear_All()
@@ -412,6 +413,7 @@ Public Class mFrmH0318MH
             Call .ShowDialog()
 
             ' 終了処理
+            Enabled = True      ' Mono closes no disabled form
             Call Me.Close()
         End With
     End Sub
@@ -993,6 +995,7 @@ Public Class mFrmH0318MH
                     End If
                 End With
                 sr.Close()
+                Enabled = True
                 Close()
             End Try
         Else
