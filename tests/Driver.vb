@@ -169,7 +169,9 @@ Friend Module Driver
         t.Start()
         mFrmH0318MH.Main()
         t.Dispose()
-        ' Finalize the program's forms while GDI+ is up: under Mono a form finalized at exit kills the process.
+        ' Dispose and finalize the program's forms now: under Mono a form finalized at exit, laying out its owner after
+        ' GDI+ is gone, kills the process.
+        gFrmプリント範囲.Dispose()
         GC.Collect()
         GC.WaitForPendingFinalizers()
         If err IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(err).Throw()
@@ -229,15 +231,20 @@ Friend Module Driver
                End Function
     End Function
 
+    ''' <summary>Sets the condition boxes.</summary>
+    Public Function Conditions(store As String, sdate As String, Optional rate As String = "50.00") As Func(Of Boolean)
+        Return Act(Sub()
+                       With gFrmプリント範囲
+                           .txt店舗From.Text = store
+                           .txt日付From.Text = sdate
+                           .txtレジFrom.Text = rate
+                       End With
+                   End Sub)
+    End Function
+
     ''' <summary>Sets the condition boxes and presses F12, answering Yes to the confirmation.</summary>
     Public Function F12(store As String, sdate As String, Optional rate As String = "50.00") As Func(Of Boolean)()
-        Return {Act(Sub()
-                        With gFrmプリント範囲
-                            .txt店舗From.Text = store
-                            .txt日付From.Text = sdate
-                            .txtレジFrom.Text = rate
-                        End With
-                    End Sub), Key(FGK_PRINT), Answer("Yes")}
+        Return {Conditions(store, sdate, rate), Key(FGK_PRINT), Answer("Yes")}
     End Function
 
     ''' <summary>The open result report.</summary>

@@ -1,0 +1,58 @@
+''' <summary>F12 実行: the checks before anything is written, and the failure paths.</summary>
+<Collection("app")>
+Public Class ExecuteTests
+
+    Public Sub New()
+        Fresh()
+    End Sub
+
+    <Fact> Public Sub F12_Refusals_WriteNothing()
+        Setting(179, 0)                                 'the lock window is on
+        Exec("update SYSTM set SIRLOCK = 20261130")
+        Store(11)
+        Product(4901, 5, 1000)
+        Dim msg17 = Rows("select MSG from MSGMF where NO = 17").Single()(0)
+        RunApp(Up,
+               Conditions("10", ""), Key(FGK_PRINT), Quiet(300),
+               Conditions("10", "2026/11/30"), Key(FGK_PRINT), Answer("OK"),
+               Conditions("10", "2027/02/01"), Key(FGK_PRINT), Answer("OK"),
+               Conditions("99", "2026/12/16"), Key(FGK_PRINT), Answer("OK"),
+               Conditions("10", "2026/12/01"), Key(FGK_PRINT), Answer("No"),
+               F12("11", "2027/01/31"), Answer("OK"),
+               Act(Sub()
+                       gFrmプリント範囲.txtレジFrom.Focus()
+                       gFrmプリント範囲.txtレジFrom.Text = "150"
+                       gFrmプリント範囲.txt店舗From.Focus()
+                   End Sub),
+               Function() gFrmプリント範囲.mblnERR_On, Conditions("10", "2026/12/16", "150"), Key(FGK_PRINT), Quiet(300),
+               Check(Sub() Assert.Equal(msg17, gFrmプリント範囲.CntFP.mcntFPstrMsg)), Key(FGK_END))
+        Assert.Equal(6, Messages.Count)
+        Assert.EndsWith(" ～ 2027/01/31 以外は入力出来ません", Messages(0))
+        Assert.Equal(Messages(0), Messages(1))
+        Assert.Equal({"店舗番号の登録がありません", "格下伝票作成処理を実行してもよろしいですか？", "格下伝票作成処理を実行してもよろしいですか？", "該当するデータがありません。"}, Messages.Skip(2))
+        Assert.Empty(Rows("select * from KAKUDOUP_H"))
+    End Sub
+
+    <Fact> Public Sub F12_FailedTaxLookup_YesStopsAndListsTheFailures()
+        Bumon(6, 9)
+        Product(4901, 5, 1000)
+        Product(4902, 6, 1000)
+        RunApp(Up, F12("10", "2026/12/16"), Answer("Yes"), Reported,
+               Check(Sub() Assert.Equal("エラー商品" & vbLf & "商品 部門 商品名" & vbLf & "4902 6 品4902", ReportText())),
+               ReportKey(Keys.F1), Function() Report() Is Nothing, Key(FGK_END))
+        Assert.Equal("税率の取得に失敗した商品があります。処理を中止しますか？", Messages(1))
+        Assert.Empty(Rows("select * from KAKUDOUP_M"))
+    End Sub
+
+    <Fact> Public Sub Insert_AFailedSlip_LeavesNoSlipOfTheRun()
+        OnUi(Sub() gintMAX仕入伝票行 = 1)
+        Exec("alter sequence KAKUDOUP_SEQ restart with 500")
+        Exec("insert into KAKUDOUP_H (KAISYA, SDATE, GRUP, TENPO, KUBN, DENP) values (1, 20261216, 0, 10, 1, 501)")
+        Product(4901, 5, 1000, esdate:=2)
+        Product(4902, 5, 1000, esdate:=1)
+        RunApp(Up, F12("10", "2026/12/16"), Answer("OK"), Key(FGK_END))
+        Assert.Equal("格下伝票作成に失敗しました。", Messages(1))
+        Assert.Equal(501, Rows("select DENP from KAKUDOUP_H").Single()(0))
+        Assert.Empty(Rows("select * from KAKUDOUP_M"))
+    End Sub
+End Class
