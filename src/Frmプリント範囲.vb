@@ -292,6 +292,13 @@ Namespace Frmプリント範囲
             End Select
         End Sub
 
+        'Mono は閉じたダイアログ（メッセージボックス等）を所有したまま終了時にファイナライズし、異常終了するため先に破棄
+        Private Sub mFrmプリント範囲_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+            For Each f In OwnedForms
+                f.Dispose()
+            Next
+        End Sub
+
         ''' <summary>Fkey(1～24) をパネルに反映して再表示</summary>
         Public Sub subFkey_Function()
             For i = 1 To 24
