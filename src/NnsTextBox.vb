@@ -24,6 +24,17 @@ Namespace NnsTextBox
         End Property
 
         Protected Overrides Sub OnLeave(e As EventArgs)
+            subCheck(True)
+            MyBase.OnLeave(e)
+        End Sub
+
+        'エラー中に値が直された時（F3 の初期値など）はすぐにエラーを解除
+        Protected Overrides Sub OnTextChanged(e As EventArgs)
+            MyBase.OnTextChanged(e)
+            If mblnError Then subCheck(False)
+        End Sub
+
+        Private Sub subCheck(blnFormat As Boolean)
             Dim blnErr As Boolean = False
             Dim decVal As Decimal
             If Trim(Text) <> "" Then
@@ -31,16 +42,15 @@ Namespace NnsTextBox
                 blnErr = Not Decimal.TryParse(strVal, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture, decVal) _
                     OrElse (NnsMinValue.HasValue AndAlso decVal < NnsMinValue.Value) _
                     OrElse (NnsMaxValue.HasValue AndAlso decVal > NnsMaxValue.Value)
-                If Not blnErr AndAlso NnsFormat <> "" Then
-                    Text = Math.Round(decVal, NnsDecimal, MidpointRounding.AwayFromZero).ToString(NnsFormat)
-                End If
             End If
             If blnErr <> mblnError Then
                 mblnError = blnErr
                 BackColor = If(blnErr, Color.Pink, Color.Empty)
                 RaiseEvent NnsErrorChanged(Me, EventArgs.Empty)
             End If
-            MyBase.OnLeave(e)
+            If blnFormat AndAlso Not blnErr AndAlso Trim(Text) <> "" AndAlso NnsFormat <> "" Then
+                Text = Math.Round(decVal, NnsDecimal, MidpointRounding.AwayFromZero).ToString(NnsFormat)
+            End If
         End Sub
 
     End Class

@@ -97,12 +97,15 @@ Public Class JobTests
                                .txt店舗From.Text = "10"
                                .txt日付From.Text = "2026/12/16"
                                .txt季節To.Text = "5"
-                               .txtレジFrom.Text = "70.00"
+                               .txtレジFrom.Focus()
+                               .txtレジFrom.Text = "150"
+                               .txt店舗From.Focus()
                            End With
-                       End Sub), Key(FGK_CANCEL),
+                       End Sub), Function() gFrmプリント範囲.mblnERR_On, Key(FGK_CANCEL),
                Check(Sub()
                          With gFrmプリント範囲
                              Assert.Equal({"0", "", "9999", "50.00"}, { .txt店舗From.Text, .txt日付From.Text, .txt季節To.Text, .txtレジFrom.Text})
+                             Assert.False(.mblnERR_On)
                          End With
                      End Sub), Key(FGK_END))
     End Sub
