@@ -1,9 +1,9 @@
 # Sourced by test.sh and start.sh: installs what is missing, starts MariaDB on 127.0.0.1:3306 and,
-# when DISPLAY is unset, Xvfb; builds the program.
+# when no display answers, Xvfb.
 set -e
 ROOT=$(cd "$(dirname "${BASH_SOURCE[0]}")/.." && pwd)
 PKGS="mono-devel libmono-system-windows-forms4.0-cil libmono-system-xml-linq4.0-cil libmono-i18n-cjk4.0-cil
- libmono-i18n4.0-all libgdiplus xvfb xauth fonts-ipafont-gothic mariadb-server mariadb-client cups printer-driver-cups-pdf"
+ libmono-i18n4.0-all libgdiplus xvfb xauth x11-utils fonts-ipafont-gothic mariadb-server mariadb-client cups printer-driver-cups-pdf"
 missing=$(for p in $PKGS; do dpkg -s "$p" >/dev/null 2>&1 || echo "$p"; done)
 if [ -n "$missing" ]; then
   apt-get update -qq && DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $missing >/dev/null
@@ -22,11 +22,16 @@ if ! $DB -e 'select 1' >/dev/null 2>&1; then
   for i in $(seq 60); do $DB -e 'select 1' >/dev/null 2>&1 && break; sleep 1; done
 fi
 
-if [ -z "$DISPLAY" ]; then
-  export DISPLAY=:77
-  if [ ! -e /tmp/.X11-unix/X77 ]; then
-    (Xvfb :77 -screen 0 1280x1024x24 -nolisten tcp >/dev/null 2>&1 &)
-    sleep 2
+# A display that answers: DISPLAY when it does, else the Xvfb started before, else a new Xvfb.
+XFILE=$HOME/.h0318mh/display
+if [ -z "$DISPLAY" ] || ! xdpyinfo >/dev/null 2>&1; then
+  export DISPLAY=:$(cat "$XFILE" 2>/dev/null)
+  if ! xdpyinfo >/dev/null 2>&1; then
+    mkdir -p "${XFILE%/*}"; : >"$XFILE"
+    (Xvfb -displayfd 3 -screen 0 1280x1024x24 -nolisten tcp 3>"$XFILE" >"$XFILE.log" 2>&1 &)
+    for i in $(seq 30); do [ -s "$XFILE" ] && break; sleep 1; done
+    export DISPLAY=:$(cat "$XFILE")
+    xdpyinfo >/dev/null || { cat "$XFILE.log" >&2; exit 1; }
   fi
 fi
 export MONO_IOMAP=all
