@@ -702,6 +702,7 @@ Public Class mFrmH0318MH
             gobjCommDB.mtrnMate.Commit()
             Return denpList
         Else
+            gobjCommDB.mtrnMate.Rollback()
             Return Nothing
         End If
     End Function

@@ -50,9 +50,14 @@ Public Class ExecuteTests
         Exec("insert into KAKUDOUP_H (KAISYA, SDATE, GRUP, TENPO, KUBN, DENP) values (1, 20261216, 0, 10, 1, 501)")
         Product(4901, 5, 1000, esdate:=2)
         Product(4902, 5, 1000, esdate:=1)
-        RunApp(Up, F12("10", "2026/12/16"), Answer("OK"), Key(FGK_END))
-        Assert.Equal("格下伝票作成に失敗しました。", Messages(1))
-        Assert.Equal(501, Rows("select DENP from KAKUDOUP_H").Single()(0))
-        Assert.Empty(Rows("select * from KAKUDOUP_M"))
+        RunApp(Up, F12("10", "2026/12/16"), Answer("OK"),
+               Check(Sub()
+                         Assert.Equal("格下伝票作成に失敗しました。", Messages(1))
+                         Assert.Equal(501, Rows("select DENP from KAKUDOUP_H").Single()(0))
+                         Assert.Empty(Rows("select * from KAKUDOUP_M"))
+                         Exec("delete from KAKUDOUP_H")
+                     End Sub),
+               F12("10", "2026/12/16"), Reported, ReportKey(Keys.F1), Function() Report() Is Nothing, Key(FGK_END))
+        Assert.Equal({502, 503}, Rows("select DENP from KAKUDOUP_H order by DENP").Select(Function(r) CInt(r(0))))
     End Sub
 End Class
