@@ -24,9 +24,9 @@ fi
 
 # A display that answers: DISPLAY when it does, else the Xvfb started before, else a new Xvfb.
 XFILE=$HOME/.h0318mh/display
-if [ -z "$DISPLAY" ] || ! xdpyinfo >/dev/null 2>&1; then
+if [ -z "$DISPLAY" ] || ! timeout 5 xdpyinfo >/dev/null 2>&1; then
   export DISPLAY=:$(cat "$XFILE" 2>/dev/null)
-  if ! xdpyinfo >/dev/null 2>&1; then
+  if ! timeout 5 xdpyinfo >/dev/null 2>&1; then
     mkdir -p "${XFILE%/*}"; : >"$XFILE"
     (Xvfb -displayfd 3 -screen 0 1280x1024x24 -nolisten tcp 3>"$XFILE" >"$XFILE.log" 2>&1 &)
     for i in $(seq 30); do [ -s "$XFILE" ] && break; sleep 1; done
