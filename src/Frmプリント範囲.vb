@@ -279,16 +279,13 @@ Namespace Frmプリント範囲
 
         Private Sub chk_CheckedChanged(sender As Object, e As EventArgs)
             Dim n As Integer = sender.Tag Mod 10
+            'ラジオは選ばれた方だけ
             Select Case sender.Tag \ 10
                 Case 1 : RaiseEvent Frmプリント範囲_Chk1Chg(n)
                 Case 2 : RaiseEvent Frmプリント範囲_Chk2chg(n)
-                Case Else
-                    If Not sender.Checked Then Exit Sub
-                    Select Case sender.Tag \ 10
-                        Case 3 : RaiseEvent Frmプリント範囲_Rbn1Chg(n)
-                        Case 4 : RaiseEvent Frmプリント範囲_Rbn2Chg(n)
-                        Case 5 : RaiseEvent Frmプリント範囲_Rbn3Chg(n)
-                    End Select
+                Case 3 : If sender.Checked Then RaiseEvent Frmプリント範囲_Rbn1Chg(n)
+                Case 4 : If sender.Checked Then RaiseEvent Frmプリント範囲_Rbn2Chg(n)
+                Case 5 : If sender.Checked Then RaiseEvent Frmプリント範囲_Rbn3Chg(n)
             End Select
         End Sub
 

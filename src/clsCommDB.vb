@@ -60,13 +60,19 @@ Namespace clsCommDB
         Private mSJIS As Text.Encoding = Text.Encoding.GetEncoding("Shift_JIS")
         Private mxs As New XmlSerializer(GetType(初期設定))
 
+        ''' <summary>sqlのコマンド。values(i)は :P{i} に渡す</summary>
+        Public Shared Function FncCommand(cnn As OracleConnection, sql As String, ParamArray values() As Object) As OracleCommand
+            Dim cmd As New OracleCommand(sql, cnn)
+            For i As Integer = 0 To values.Length - 1
+                cmd.Parameters.Add("P" & i, values(i))
+            Next
+            Return cmd
+        End Function
+
         ''' <summary>SQLを実行してdtへ。values(i)は :P{i} に渡す。DBエラーはFalse</summary>
         Public Shared Function FncSQL_DataTable(cnn As OracleConnection, dt As DataTable, sql As String, ParamArray values() As Object) As Boolean
             Try
-                Using cmd As New OracleCommand(sql, cnn), da As New OracleDataAdapter(cmd)
-                    For i As Integer = 0 To values.Length - 1
-                        cmd.Parameters.Add("P" & i, values(i))
-                    Next
+                Using cmd As OracleCommand = FncCommand(cnn, sql, values), da As New OracleDataAdapter(cmd)
                     da.Fill(dt)
                 End Using
                 Return True

@@ -74,12 +74,8 @@ Namespace clsKAKUDOUP
 
         'insert into 表 (列...) values (:P0, :P1, ...)
         Private Sub subInsert(strTable As String, strCols As String, ParamArray values() As Object)
-            Using cmd As New OracleCommand("", mcnnMate)
-                For i As Integer = 0 To values.Length - 1
-                    cmd.Parameters.Add("P" & i, values(i))
-                Next
-                cmd.CommandText = "insert into " & strTable & " (" & strCols & ") values (" &
-                    String.Join(",", cmd.Parameters.Select(Function(p) ":" & p.ParameterName)) & ")"
+            Dim strVals As String = String.Join(",", values.Select(Function(v, i) ":P" & i))
+            Using cmd As OracleCommand = clsCommDB.mclsCommDB.FncCommand(mcnnMate, "insert into " & strTable & " (" & strCols & ") values (" & strVals & ")", values)
                 cmd.Transaction = mtrnOracle
                 cmd.ExecuteNonQuery()
             End Using

@@ -29,10 +29,7 @@ Friend Module Driver
     End Function
 
     Public Sub Exec(sql As String, ParamArray v() As Object)
-        Using cmd As New OracleCommand(sql, Cnn())
-            For i = 0 To v.Length - 1
-                cmd.Parameters.Add("P" & i, v(i))
-            Next
+        Using cmd = clsCommDB.mclsCommDB.FncCommand(Cnn(), sql, v)
             cmd.ExecuteNonQuery()
         End Using
     End Sub

@@ -30,7 +30,6 @@ Namespace GrapeCity.ActiveReports.Export.Pdf.Section
 
     <Flags>
     Public Enum PdfPermissions
-        None = 0
         AllowPrint = 1
         AllowModify = 2
         AllowCopy = 4

@@ -131,9 +131,6 @@ Namespace Oracle.DataAccess.Client
         Public Property Transaction As OracleTransaction
         Public ReadOnly Property Parameters As New OracleParameterCollection()
 
-        Public Sub New()
-        End Sub
-
         Public Sub New(sql As String, cnn As OracleConnection)
             CommandText = sql
             Connection = cnn
@@ -153,12 +150,6 @@ Namespace Oracle.DataAccess.Client
         Public Function ExecuteNonQuery() As Integer
             Using cmd As MySqlCommand = ToMySql()
                 Return cmd.ExecuteNonQuery()
-            End Using
-        End Function
-
-        Public Function ExecuteScalar() As Object
-            Using cmd As MySqlCommand = ToMySql()
-                Return cmd.ExecuteScalar()
             End Using
         End Function
 
