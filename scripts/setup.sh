@@ -3,7 +3,7 @@
 set -e
 ROOT=$(cd "$(dirname "${BASH_SOURCE[0]}")/.." && pwd)
 PKGS="mono-devel libmono-system-windows-forms4.0-cil libmono-system-xml-linq4.0-cil libmono-i18n-cjk4.0-cil
- libmono-i18n4.0-all libgdiplus xvfb xauth x11-utils fonts-ipafont-gothic mariadb-server mariadb-client cups printer-driver-cups-pdf"
+ libmono-i18n4.0-all libgdiplus locales xvfb xauth x11-utils fonts-ipafont-gothic mariadb-server mariadb-client cups printer-driver-cups-pdf"
 missing=$(for p in $PKGS; do dpkg -s "$p" >/dev/null 2>&1 || echo "$p"; done)
 if [ -n "$missing" ]; then
   apt-get update -qq && DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $missing >/dev/null
@@ -35,6 +35,9 @@ if [ -z "$DISPLAY" ] || ! timeout 5 xdpyinfo >/dev/null 2>&1; then
   fi
 fi
 export MONO_IOMAP=all
+# The locale of the Japanese machines the program is written for (Mono takes its culture from LC_ALL, else LANG).
+locale -a | grep -qx ja_JP.utf8 || localedef -i ja_JP -f UTF-8 ja_JP.UTF-8
+unset LC_ALL; export LANG=ja_JP.UTF-8
 
 # A printer to print on (cups-pdf): the preview's F9 prints through a PrintDialog.
 if ! lpstat -p PDF >/dev/null 2>&1; then
@@ -42,4 +45,4 @@ if ! lpstat -p PDF >/dev/null 2>&1; then
   lpadmin -p PDF -v cups-pdf:/ -E -m lsb/usr/cups-pdf/CUPS-PDF_opt.ppd
 fi
 
-load_db() { $DB < "$ROOT/db/H0318MH.sql"; }
+load_db() { $DB --default-character-set=utf8mb4 < "$ROOT/db/H0318MH.sql"; }

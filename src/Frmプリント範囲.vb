@@ -141,7 +141,7 @@ Namespace Frmプリント範囲
         End Sub
 
         Private Function fncTxt(i As Integer) As NnsTextBox.NnsTextBox
-            fncTxt = New NnsTextBox.NnsTextBox With {.Tag = i}
+            fncTxt = New NnsTextBox.NnsTextBox With {.Tag = i, .NnsDate = fncDate(i)}
             AddHandler fncTxt.Enter, AddressOf txt_Enter
             AddHandler fncTxt.Leave, AddressOf txt_Leave
             AddHandler fncTxt.TextChanged, Sub(s, e) RaiseEvent Frmプリント範囲_Txtchg(i)

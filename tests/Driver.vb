@@ -158,10 +158,13 @@ Friend Module Driver
                                Catch ex As Exception
                                    If err Is Nothing Then err = ex
                                    q.Clear()
+                               End Try
+                               ' After a failure, every form the program still opens is closed too.
+                               If err IsNot Nothing Then
                                    For Each f In Application.OpenForms.Cast(Of Form).Reverse().ToList()
                                        f.Close()
                                    Next
-                               End Try
+                               End If
                            End Sub
         t.Start()
         mFrmH0318MH.Main()

@@ -12,6 +12,7 @@ Public Class ExecuteTests
         Store(11)
         Product(4901, 5, 1000)
         Dim msg17 = Rows("select MSG from MSGMF where NO = 17").Single()(0)
+        Dim refused = Function() {Key(FGK_PRINT), Quiet(300), Check(Sub() Assert.Equal(msg17, gFrmプリント範囲.CntFP.mcntFPstrMsg))}
         RunApp(Up,
                Conditions("10", ""), Key(FGK_PRINT), Quiet(300),
                Conditions("10", "2026/11/30"), Key(FGK_PRINT), Answer("OK"),
@@ -19,15 +20,11 @@ Public Class ExecuteTests
                Conditions("99", "2026/12/16"), Key(FGK_PRINT), Answer("OK"),
                Conditions("10", "2026/12/01"), Key(FGK_PRINT), Answer("No"),
                F12("11", "2027/01/31"), Answer("OK"),
-               Act(Sub()
-                       gFrmプリント範囲.txtレジFrom.Focus()
-                       gFrmプリント範囲.txtレジFrom.Text = "150"
-                       gFrmプリント範囲.txt店舗From.Focus()
-                   End Sub),
-               Function() gFrmプリント範囲.mblnERR_On, Conditions("10", "2026/12/16", "150"), Key(FGK_PRINT), Quiet(300),
-               Check(Sub() Assert.Equal(msg17, gFrmプリント範囲.CntFP.mcntFPstrMsg)), Key(FGK_END))
+               Act(Sub() gFrmプリント範囲.txtレジFrom.Focus()), Conditions("10", "2026/12/16", "150"), refused(),
+               Check(Sub() Assert.Same(gFrmプリント範囲.txtレジFrom, gFrmプリント範囲.ActiveControl)),
+               Conditions("", "2026/12/16"), refused(), Key(FGK_END))
         Assert.Equal(6, Messages.Count)
-        Assert.EndsWith(" ～ 2027/01/31 以外は入力出来ません", Messages(0))
+        Assert.Equal("仕入ロック日 2026/12/01 ～ 2027/01/31 以外は入力出来ません", Messages(0))
         Assert.Equal(Messages(0), Messages(1))
         Assert.Equal({"店舗番号の登録がありません", "格下伝票作成処理を実行してもよろしいですか？", "格下伝票作成処理を実行してもよろしいですか？", "該当するデータがありません。"}, Messages.Skip(2))
         Assert.Empty(Rows("select * from KAKUDOUP_H"))
