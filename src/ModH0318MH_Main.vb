@@ -501,13 +501,13 @@ Partial Module ModH0318MH_Main
     ''' <summary>
     ''' Created on the first call to fncGet税込額 and kept for the life of the module.
     ''' </summary>
-    Dim _TaxCache As Dictionary(Of Integer, Decimal?)
+    Dim _TaxCache As Dictionary(Of (Integer, Integer), Decimal?)
     ''' <summary>
     ''' 税込額を求める
     ''' </summary>
     Public Function fncGet税込額(ByVal dec税抜額 As Decimal, ByVal int端数処理 As Integer, ByVal intBumon As Integer, ByVal intDate As Integer, ByRef blnZeiErr As Boolean) As Decimal
         If _TaxCache Is Nothing Then
-            _TaxCache = New Dictionary(Of Integer, Decimal?)
+            _TaxCache = New Dictionary(Of (Integer, Integer), Decimal?)
         End If
         Dim mcls税込額算出 As cls共通.mclsTAX
         Dim intZeiNo As Integer
@@ -520,8 +520,8 @@ Partial Module ModH0318MH_Main
         intZeiNo = 1
         decZeiRate = 0
         blnRet = True
-        ' The cache is keyed by department alone.
-        If Not _TaxCache.ContainsKey(intBumon) Then
+        ' The cache is keyed by department and date, as the rate depends on both.
+        If Not _TaxCache.ContainsKey((intBumon, intDate)) Then
             '部門がある場合はデータを取得
             If 0 < intBumon Then
                 '部門リストデータ取得
@@ -563,15 +563,15 @@ Partial Module ModH0318MH_Main
             End If
             ' Only a fully successful lookup caches a real rate.
             If blnRet = True Then
-                _TaxCache.Add(intBumon, decZeiRate)
+                _TaxCache.Add((intBumon, intDate), decZeiRate)
             Else
-                _TaxCache.Add(intBumon, Nothing)
+                _TaxCache.Add((intBumon, intDate), Nothing)
                 blnZeiErr = True
             End If
         Else
             ' A cached Nothing means the earlier lookup failed. decZeiRate then stays 0 and the
             ' amount below is computed at rate 0.
-            decZeiTemp = _TaxCache(intBumon)
+            decZeiTemp = _TaxCache((intBumon, intDate))
             If decZeiTemp.HasValue Then
                 decZeiRate = decZeiTemp.Value
             Else

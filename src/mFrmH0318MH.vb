@@ -189,22 +189,22 @@ Public Class mFrmH0318MH
         '
         gintLockDate = gobjSystm.mudtSYSTM(0).mintSIRLOCK
         ' The yyyyMMdd integer gets slashes through the numeric format so that Date.Parse can read
-        ' it.
-        c年月日 = Date.Parse(Format(gintLockDate, "0000/00/00"))
-        c月初 = c年月日.AddDays(1)
-        '
-        '     "システム情報のロック最終日にシステム日をプラス する"
-        '
-        strLock = gintLockDate
-        strLock = strLock.Substring(0, 4) & "/" & strLock.Substring(4, 2) & "/" & strLock.Substring(6, 2)
-        c年月日 = New Date(c月初.Year, c月初.Month, 1) '当月1日
-        c年月 = c年月日.AddMonths(1) '翌月1日
-        c月末 = c年月.AddDays(-1)
-        ' c月初 is the day after the lock date and c月末 is the end of that month. The upper bound
-        ' moves that month end one month on with AddMonths, which keeps the day number. A month
-        ' ending on the 30th therefore gives the 30th of the next month even when that month has
-        ' 31 days.
-        gintLockDateEnd = CInt(Format(c月末.AddMonths(1), "yyyyMMdd"))
+        ' it. A lock date of 0 (none) has no window, as in Execute.
+        If gintLockDate > 0 Then
+            c年月日 = Date.Parse(Format(gintLockDate, "0000/00/00"))
+            c月初 = c年月日.AddDays(1)
+            '
+            '     "システム情報のロック最終日にシステム日をプラス する"
+            '
+            strLock = gintLockDate
+            strLock = strLock.Substring(0, 4) & "/" & strLock.Substring(4, 2) & "/" & strLock.Substring(6, 2)
+            c年月日 = New Date(c月初.Year, c月初.Month, 1) '当月1日
+            c年月 = c年月日.AddMonths(1) '翌月1日
+            c月末 = c年月.AddDays(-1)
+            ' c月初 is the day after the lock date and c月末 is the end of that month. The upper bound
+            ' is the end of the next month: the day before the first of the month after it.
+            gintLockDateEnd = CInt(Format(c年月.AddMonths(1).AddDays(-1), "yyyyMMdd"))
+        End If
         '
         ' 小数点以下桁数の取得
         gintIniCYOUAI = 0

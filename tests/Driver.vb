@@ -121,6 +121,7 @@ Friend Module Driver
             Dim th As New Thread(Sub()
                                      Try
                                          Drive(steps, closed)
+                                         closed.Set()
                                      Catch ex As Exception
                                          err = ex
                                          closed.Set()
@@ -139,7 +140,7 @@ Friend Module Driver
             If TypeOf s Is [Delegate] Then q.Enqueue(Function() s.DynamicInvoke()) Else For Each x In s : q.Enqueue(x) : Next
         Next
         Dim total = q.Count
-        If mPoster Is Nothing Then mPoster = New Control() : mPoster.CreateControl()
+        mPoster = New Control() : mPoster.CreateControl()   ' on the thread that runs the program, where Act posts its work
         ' What a new process of the program would start with.
         gdtbSname = New DataTable
         gFrmプリント範囲 = New Frmプリント範囲.mFrmプリント範囲()

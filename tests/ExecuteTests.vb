@@ -28,6 +28,11 @@ Public Class ExecuteTests
         Assert.Equal(Messages(0), Messages(1))
         Assert.Equal({"店舗番号の登録がありません", "格下伝票作成処理を実行してもよろしいですか？", "格下伝票作成処理を実行してもよろしいですか？", "該当するデータがありません。"}, Messages.Skip(2))
         Assert.Empty(Rows("select * from KAKUDOUP_H"))
+        Exec("update SYSTM set SIRLOCK = 20261031")     'a lock month of 30 days: the window ends on 2026/12/31
+        RunApp(Up, F12("11", "2026/12/31"), Answer("OK"), Key(FGK_END))
+        Exec("update SYSTM set SIRLOCK = 0")            'no lock date: no window (aside, as a failed Load leaves Sub Main running)
+        RunAppAside(Up, F12("11", "2020/01/01"), Answer("OK"), Key(FGK_END))
+        Assert.Equal({"該当するデータがありません。", "該当するデータがありません。"}, {Messages(7), Messages(9)})
     End Sub
 
     <Fact> Public Sub F12_FailedTaxLookup_YesStopsAndListsTheFailures()
