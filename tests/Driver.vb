@@ -113,28 +113,30 @@ Friend Module Driver
 
     ''' <summary>
     ''' Runs the program on a thread of its own until the steps are done and its forms are closed. Under Mono the loop
-    ''' of Sub Main goes on when its form closes in Load, so that thread is left behind.
+    ''' of Sub Main goes on when its form closes in Load, so that thread is left behind. A failed step is thrown here.
     ''' </summary>
     Public Sub RunAppAside(ParamArray steps() As Object)
         Dim err As Exception = Nothing
-        Using closed As New ManualResetEventSlim()
-            Dim th As New Thread(Sub()
-                                     Try
-                                         Drive(steps, closed)
-                                         closed.Set()
-                                     Catch ex As Exception
-                                         err = ex
-                                         closed.Set()
-                                     End Try
-                                 End Sub) With {.IsBackground = True}
-            th.SetApartmentState(ApartmentState.STA)
-            th.Start()
-            Assert.True(closed.Wait(30000), "the program did not close")
-        End Using
+        Dim closed As New ManualResetEventSlim()
+        ' The first call tells the outcome: the steps done and the forms closed, the program ended, or a failure.
+        Dim ended As Action(Of Exception) = Sub(ex)
+                                                If Not closed.IsSet Then err = ex : closed.Set()
+                                            End Sub
+        Dim th As New Thread(Sub()
+                                 Try
+                                     Drive(steps, ended)
+                                     ended(Nothing)
+                                 Catch ex As Exception
+                                     ended(ex)
+                                 End Try
+                             End Sub) With {.IsBackground = True}
+        th.SetApartmentState(ApartmentState.STA)
+        th.Start()
+        Assert.True(closed.Wait(30000), "the program did not close")
         If err IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(err).Throw()
     End Sub
 
-    Private Sub Drive(steps() As Object, closed As ManualResetEventSlim)
+    Private Sub Drive(steps() As Object, ended As Action(Of Exception))
         Dim q As New Queue(Of Func(Of Boolean))
         For Each s In steps
             If TypeOf s Is [Delegate] Then q.Enqueue(Function() s.DynamicInvoke()) Else For Each x In s : q.Enqueue(x) : Next
@@ -152,9 +154,9 @@ Friend Module Driver
                                Try
                                    If q.Count > 0 AndAlso q.Peek()() Then q.Dequeue() : sw.Restart()
                                    If q.Count > 0 AndAlso sw.Elapsed.TotalSeconds > 20 Then Throw New TimeoutException("step " & (total - q.Count + 1) & " did not come to pass")
-                                   If closed IsNot Nothing AndAlso q.Count = 0 AndAlso Application.OpenForms.Cast(Of Form).All(Function(f) f.IsDisposed OrElse Not f.Visible) Then
+                                   If ended IsNot Nothing AndAlso q.Count = 0 AndAlso Application.OpenForms.Cast(Of Form).All(Function(f) f.IsDisposed OrElse Not f.Visible) Then
                                        t.Stop()
-                                       closed.Set()
+                                       ended(err)
                                    End If
                                Catch ex As Exception
                                    If err Is Nothing Then err = ex
