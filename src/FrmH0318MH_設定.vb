@@ -34,17 +34,17 @@ Public Class FrmH0318MH_設定
         '---------------------------------------------------------------------------------------
         CntFP.mcntFPintF_FUNC(0) = True
         '  F1 終了
-        CntFP.mcntFPintF_FUNC(1) = True
-        CntFP.mcntFPstrL_NAME(1) = "F1"
-        CntFP.mcntFPstrB_NAME(1) = "終了"
-        CntFP.mcntFPcolBColor(1) = Color.LightCoral
-        CntFP.mcntFPcolFColor(1) = Color.Black
+        CntFP.mcntFPintF_FUNC(F終了) = True
+        CntFP.mcntFPstrL_NAME(F終了) = "F1"
+        CntFP.mcntFPstrB_NAME(F終了) = "終了"
+        CntFP.mcntFPcolBColor(F終了) = Color.LightCoral
+        CntFP.mcntFPcolFColor(F終了) = Color.Black
         '  F3 中止
-        CntFP.mcntFPintF_FUNC(3) = True
-        CntFP.mcntFPstrL_NAME(3) = "F3"
-        CntFP.mcntFPstrB_NAME(3) = "中止"
-        CntFP.mcntFPcolBColor(3) = Color.LightPink
-        CntFP.mcntFPcolFColor(3) = Color.Red
+        CntFP.mcntFPintF_FUNC(F中止) = True
+        CntFP.mcntFPstrL_NAME(F中止) = "F3"
+        CntFP.mcntFPstrB_NAME(F中止) = "中止"
+        CntFP.mcntFPcolBColor(F中止) = Color.LightPink
+        CntFP.mcntFPcolFColor(F中止) = Color.Red
         '  F12 実行
         CntFP.mcntFPintF_FUNC(F実行) = True
         CntFP.mcntFPstrL_NAME(F実行) = "F12"
@@ -72,10 +72,9 @@ Public Class FrmH0318MH_設定
 
     Private Sub FrmH0318MH_設定_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown
 
-        ' Keys.F1 is 112 and Keys.F12 is 123, so subtracting 111 gives the panel key number.
-        ' For example, F12 becomes 12, which equals F実行.
-        If (112 <= e.KeyCode) And (e.KeyCode <= 123) Then                       ' F1-F12の判定
-            CntFP.cntFkey_Down_Chk(e.KeyCode - 111)                       ' ｾﾝﾄﾗﾙﾌｧﾝｸｼｮﾝｷｰﾊﾟﾈﾙkey down ｲﾍﾞﾝﾄ
+        ' Keys.F1 becomes panel key 1, so F12 becomes 12, which equals F実行.
+        If (Keys.F1 <= e.KeyCode) And (e.KeyCode <= Keys.F12) Then                       ' F1-F12の判定
+            CntFP.cntFkey_Down_Chk(e.KeyCode - Keys.F1 + 1)                       ' ｾﾝﾄﾗﾙﾌｧﾝｸｼｮﾝｷｰﾊﾟﾈﾙkey down ｲﾍﾞﾝﾄ
         End If
 
     End Sub
@@ -84,11 +83,11 @@ Public Class FrmH0318MH_設定
 
         '   画面遷移（上段）
         Select Case e
-            Case 1                                      ' 終了指示
+            Case F終了                                  ' 終了指示
                 ' Key 1 (F1) is the only key that acts. The form closes without running
                 ' anything.
                 Me.Close()
-            Case 3                                      ' 中止指示
+            Case F中止                                  ' 中止指示
             Case F実行                                   ' 実行指示
 
         End Select

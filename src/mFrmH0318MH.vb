@@ -393,10 +393,10 @@ Public Class mFrmH0318MH
             ' ファンクションキー制御
             .Fkey(FGK_END) = True
             .Fkey(FGK_CANCEL) = True
-            .Fkey(5) = False
-            .Fkey(6) = False
-            .Fkey(7) = False
-            .Fkey(8) = False
+            .Fkey(C_F印刷) = False
+            .Fkey(C_F即印刷) = False
+            .Fkey(C_FＰＤＦ) = False
+            .Fkey(C_FＣＳＶ) = False
             .Fkey(FGK_PRINT) = True
             .Fkey(FGK_SHT_F1) = True
             .Fkey(FGK_SHT_F5) = True
@@ -1340,9 +1340,9 @@ Private Sub subラジオボックス定義変換処理(ByVal strData() As String
     Private Sub subＣｏｍｍａｎｄ項目定義変換処理(ByVal strData() As String)
         Dim i As Integer
         '
-        Const CONST_코맨드개시번호 As Integer = 0
+        Const CONST_コマンド開始番号 As Integer = 0
         '
-        For i = CONST_코맨드개시번호 To strData.GetUpperBound(0)
+        For i = CONST_コマンド開始番号 To strData.GetUpperBound(0)
             Select Case i
                 Case 0
                     '
