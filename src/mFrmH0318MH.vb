@@ -83,9 +83,7 @@ Public Class mFrmH0318MH
     Private Sub mFrmH0318MH_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim c年月日 As Date
         Dim c年月 As Date
-        Dim strLock As String
         Dim c月初 As Date
-        Dim c月末 As Date
         '
         gstrVER = "Ver " & ProductVersion
         gstrAPL_PATH = Application.StartupPath '実行形式の格納フォルダー
@@ -139,22 +137,22 @@ Public Class mFrmH0318MH
         ' 初期設定取得
         gintIni会社 = CInt(gobjCommDB.Xml初期設定.Xml会社)
         gintIni店舗 = CInt(gobjCommDB.Xml初期設定.Xml店舗)
-        gstrIni名称 = CStr(gobjCommDB.Xml初期設定.Xml名称)
+        gstrIni名称 = gobjCommDB.Xml初期設定.Xml名称
         gintIni端末 = CInt(gobjCommDB.Xml初期設定.Xml端末)
-        gstrIni端末名称 = CStr(gobjCommDB.Xml初期設定.Xml端末名称)
+        gstrIni端末名称 = gobjCommDB.Xml初期設定.Xml端末名称
         glngIni担当者 = CLng(gobjCommDB.Xml初期設定.Xml担当者)
         gintInt複数起動 = CInt(gobjCommDB.Xml初期設定.Xml複数起動)
-        gstrIniオラクル = CStr(gobjCommDB.Xml初期設定.Xmlオラクル)
-        gstrIniCSV_READ_PATH = CStr(gobjCommDB.Xml初期設定.XmlCSV_READ_PATH)
-        gstrIniCSV_READ_PATHLast = CStr(gobjCommDB.Xml初期設定.XmlCSV_READ_PATHLast)
+        gstrIniオラクル = gobjCommDB.Xml初期設定.Xmlオラクル
+        gstrIniCSV_READ_PATH = gobjCommDB.Xml初期設定.XmlCSV_READ_PATH
+        gstrIniCSV_READ_PATHLast = gobjCommDB.Xml初期設定.XmlCSV_READ_PATHLast
         gintIniCSV_READ_Last = CInt(gobjCommDB.Xml初期設定.XmlCSV_READ_Last)
-        gstrIniCSV_WRITE_PATH = CStr(gobjCommDB.Xml初期設定.XmlCSV_WRITE_PATH)
-        gstrIniCSV_WRITE_PATHLast = CStr(gobjCommDB.Xml初期設定.XmlCSV_WRITE_PATHLast)
+        gstrIniCSV_WRITE_PATH = gobjCommDB.Xml初期設定.XmlCSV_WRITE_PATH
+        gstrIniCSV_WRITE_PATHLast = gobjCommDB.Xml初期設定.XmlCSV_WRITE_PATHLast
         gintIniCSV_WRITE_Last = CInt(gobjCommDB.Xml初期設定.XmlCSV_WRITE_Last)
-        gstrIniEXCEL_PATH = CStr(gobjCommDB.Xml初期設定.XmlEXCEL_PATH)
-        gstrIniPDF_PATH = CStr(gobjCommDB.Xml初期設定.XmlPDF_PATH)
-        gstrIniLOG_PATH = CStr(gobjCommDB.Xml初期設定.XmlLOG_PATH)
-        gstrIniLOG = CStr(gobjCommDB.Xml初期設定.XmlLOG)
+        gstrIniEXCEL_PATH = gobjCommDB.Xml初期設定.XmlEXCEL_PATH
+        gstrIniPDF_PATH = gobjCommDB.Xml初期設定.XmlPDF_PATH
+        gstrIniLOG_PATH = gobjCommDB.Xml初期設定.XmlLOG_PATH
+        gstrIniLOG = gobjCommDB.Xml初期設定.XmlLOG
         gintIni端末Level = CInt(gobjCommDB.Xml初期設定.Xml端末Level)
         gintIni担当Level = CInt(gobjCommDB.Xml初期設定.Xml担当Level)
         gintIniメンテMode = CInt(gobjCommDB.Xml初期設定.XmlメンテMode)
@@ -163,7 +161,7 @@ Public Class mFrmH0318MH
         gintIniPrintNo = CInt(gobjCommDB.Xml初期設定.XmlPrintNo)
         gintIni検索 = CInt(gobjCommDB.Xml初期設定.Xml検索)
         gintIni処理店舗 = CInt(gobjCommDB.Xml初期設定.Xml処理店舗)
-        gstrIniプリンター = CStr(gobjCommDB.Xml初期設定.Xmlプリンター)
+        gstrIniプリンター = gobjCommDB.Xml初期設定.Xmlプリンター
         gintIni週開始曜日 = CInt(gobjCommDB.Xml初期設定.Xml週開始曜日)
         gintIni下代表示 = CInt(gobjCommDB.Xml初期設定.Xml下代表示)
         gintIniTotalPage = CInt(gobjCommDB.Xml初期設定.XmlTotalPage)
@@ -196,13 +194,10 @@ Public Class mFrmH0318MH
             '
             '     "システム情報のロック最終日にシステム日をプラス する"
             '
-            strLock = gintLockDate
-            strLock = strLock.Substring(0, 4) & "/" & strLock.Substring(4, 2) & "/" & strLock.Substring(6, 2)
             c年月日 = New Date(c月初.Year, c月初.Month, 1) '当月1日
             c年月 = c年月日.AddMonths(1) '翌月1日
-            c月末 = c年月.AddDays(-1)
-            ' c月初 is the day after the lock date and c月末 is the end of that month. The upper bound
-            ' is the end of the next month: the day before the first of the month after it.
+            ' c月初 is the day after the lock date. The upper bound is the end of the next month:
+            ' the day before the first of the month after it.
             gintLockDateEnd = CInt(Format(c年月.AddMonths(1).AddDays(-1), "yyyyMMdd"))
         End If
         '
@@ -719,7 +714,7 @@ Public Class mFrmH0318MH
         data.mlngCD = r("CD")
         ' Only one code column is selected, so SCD repeats CD.
         data.mlngSCD = data.mlngCD
-        data.mstrNM = String.Concat("", r("NM").ToString())
+        data.mstrNM = r("NM").ToString()
         data.mstrKANA = ""
         data.mstrKIKAKU = ""
         data.mintBUMON = r("BUMON")
@@ -727,8 +722,8 @@ Public Class mFrmH0318MH
         data.mintCLASS = 0
         data.mintREPOT = 0
         data.mstrHINBAN = ""
-        data.mstrCOLOR = String.Concat("", r("COLOR").ToString())
-        data.mstrSSIZE = String.Concat("", r("SSIZE").ToString())
+        data.mstrCOLOR = r("COLOR").ToString()
+        data.mstrSSIZE = r("SSIZE").ToString()
         data.mintURITAX = r("URITAX")
         data.mintSIRTAX = r("SIRTAX")
         data.mintITAK = r("ITAK")
@@ -764,15 +759,12 @@ Public Class mFrmH0318MH
         data.mdecSDKINS = r("SDKINS")
         data.mdecBUDUMI_KIN = r("BUDUMI_KIN")
 
-        data.mstrHINBAN = String.Concat("", r("HINBAN").ToString())
+        data.mstrHINBAN = r("HINBAN").ToString()
 
         Return data
     End Function
 
-    Private Function ConvertTo(sdate As Integer, kakeritu As Decimal, udtSYOHN As clsSYOHN.mclsSYOHN.Data, ByRef zeiError As Boolean) As clsKAKUDOUP.mclsKAKUDOUP.Data_M
-        Dim rate As Decimal = kakeritu
-        ' The processing date is what fncGet税込額 receives as its date argument for every line.
-        Dim tax As Integer = sdate
+    Private Function ConvertTo(sdate As Integer, rate As Decimal, udtSYOHN As clsSYOHN.mclsSYOHN.Data, ByRef zeiError As Boolean) As clsKAKUDOUP.mclsKAKUDOUP.Data_M
         Dim zError As Boolean = False
 
         Dim rtn As New clsKAKUDOUP.mclsKAKUDOUP.Data_M()
@@ -802,7 +794,7 @@ Public Class mFrmH0318MH
             ' with 2 and the cost rounding mode from setting 302, plus BUDUMI_KIN. With SDKIN
             ' 1000, rate 50 and BUDUMI_KIN 20 this gives 500 + 20 = 520.
             rtn.mdecDKIN_N = fncRound(udtSYOHN.mdecSDKIN * rate / 100, 2, gintRound原価) + udtSYOHN.mdecBUDUMI_KIN
-            rtn.mdecDKINS_N = fncGet税込額(rtn.mdecDKIN_N, gint端数処理, rtn.mintBUMON, tax, zError)
+            rtn.mdecDKINS_N = fncGet税込額(rtn.mdecDKIN_N, gint端数処理, rtn.mintBUMON, sdate, zError)
         Else
             rtn.mdecDKIN_N = 0
             rtn.mdecDKINS_N = 0
@@ -843,7 +835,7 @@ Public Class mFrmH0318MH
         ' The second tax lookup is skipped once the first has failed, so zError keeps the first
         ' failure. It is also skipped for a zero amount, which leaves 0.
         If Not zError AndAlso Not rtn.mdecSDKIN_N = 0 Then
-            rtn.mdecSDKINS_N = fncGet税込額(rtn.mdecSDKIN_N, gint端数処理, rtn.mintBUMON, tax, zError)
+            rtn.mdecSDKINS_N = fncGet税込額(rtn.mdecSDKIN_N, gint端数処理, rtn.mintBUMON, sdate, zError)
         Else
             rtn.mdecSDKINS_N = 0
         End If
@@ -1204,42 +1196,42 @@ Public Class mFrmH0318MH
             .mblnchkNm1Flag = CBool(strData(7))
             .mintchkNm1_X = CInt(strData(8))
             .mintchkNm1_Y = CInt(strData(9))
-            .mstrchkNm1 = Trim(CStr(strData(10)))
+            .mstrchkNm1 = Trim(strData(10))
             '
             .mblnchkNm2Flag = CBool(strData(11))
             .mintchkNm2_X = CInt(strData(12))
             .mintchkNm2_Y = CInt(strData(13))
-            .mstrchkNm2 = Trim(CStr(strData(14)))
+            .mstrchkNm2 = Trim(strData(14))
             '
             .mblnchkNm3Flag = CBool(strData(15))
             .mintchkNm3_X = CInt(strData(16))
             .mintchkNm3_Y = CInt(strData(17))
-            .mstrchkNm3 = Trim(CStr(strData(18)))
+            .mstrchkNm3 = Trim(strData(18))
             '
             .mblnchkNm4Flag = CBool(strData(19))
             .mintchkNm4_X = CInt(strData(20))
             .mintchkNm4_Y = CInt(strData(21))
-            .mstrchkNm4 = Trim(CStr(strData(22)))
+            .mstrchkNm4 = Trim(strData(22))
             '
             .mblnchkNm5Flag = CBool(strData(23))
             .mintchkNm5_X = CInt(strData(24))
             .mintchkNm5_Y = CInt(strData(25))
-            .mstrchkNm5 = Trim(CStr(strData(26)))
+            .mstrchkNm5 = Trim(strData(26))
             '
             .mblnchkNm6Flag = CBool(strData(27))
             .mintchkNm6_X = CInt(strData(28))
             .mintchkNm6_Y = CInt(strData(29))
-            .mstrchkNm6 = Trim(CStr(strData(30)))
+            .mstrchkNm6 = Trim(strData(30))
             '
             .mblnchkNm7Flag = CBool(strData(31))
             .mintchkNm7_X = CInt(strData(32))
             .mintchkNm7_Y = CInt(strData(33))
-            .mstrchkNm7 = Trim(CStr(strData(34)))
+            .mstrchkNm7 = Trim(strData(34))
             '
             .mblnchkNm8Flag = CBool(strData(35))
             .mintchkNm8_X = CInt(strData(36))
             .mintchkNm8_Y = CInt(strData(37))
-            .mstrchkNm8 = Trim(CStr(strData(38)))
+            .mstrchkNm8 = Trim(strData(38))
         End With
     End Sub
     
@@ -1256,42 +1248,42 @@ Private Sub subラジオボックス定義変換処理(ByVal strData() As String
             .mblnchkNm1Flag = CBool(strData(7))
             .mintchkNm1_X = CInt(strData(8))
             .mintchkNm1_Y = CInt(strData(9))
-            .mstrchkNm1 = Trim(CStr(strData(10)))
+            .mstrchkNm1 = Trim(strData(10))
             '
             .mblnchkNm2Flag = CBool(strData(11))
             .mintchkNm2_X = CInt(strData(12))
             .mintchkNm2_Y = CInt(strData(13))
-            .mstrchkNm2 = Trim(CStr(strData(14)))
+            .mstrchkNm2 = Trim(strData(14))
             '
             .mblnchkNm3Flag = CBool(strData(15))
             .mintchkNm3_X = CInt(strData(16))
             .mintchkNm3_Y = CInt(strData(17))
-            .mstrchkNm3 = Trim(CStr(strData(18)))
+            .mstrchkNm3 = Trim(strData(18))
             '
             .mblnchkNm4Flag = CBool(strData(19))
             .mintchkNm4_X = CInt(strData(20))
             .mintchkNm4_Y = CInt(strData(21))
-            .mstrchkNm4 = Trim(CStr(strData(22)))
+            .mstrchkNm4 = Trim(strData(22))
             '
             .mblnchkNm5Flag = CBool(strData(23))
             .mintchkNm5_X = CInt(strData(24))
             .mintchkNm5_Y = CInt(strData(25))
-            .mstrchkNm5 = Trim(CStr(strData(26)))
+            .mstrchkNm5 = Trim(strData(26))
             '
             .mblnchkNm6Flag = CBool(strData(27))
             .mintchkNm6_X = CInt(strData(28))
             .mintchkNm6_Y = CInt(strData(29))
-            .mstrchkNm6 = Trim(CStr(strData(30)))
+            .mstrchkNm6 = Trim(strData(30))
             '
             .mblnchkNm7Flag = CBool(strData(31))
             .mintchkNm7_X = CInt(strData(32))
             .mintchkNm7_Y = CInt(strData(33))
-            .mstrchkNm7 = Trim(CStr(strData(34)))
+            .mstrchkNm7 = Trim(strData(34))
             '
             .mblnchkNm8Flag = CBool(strData(35))
             .mintchkNm8_X = CInt(strData(36))
             .mintchkNm8_Y = CInt(strData(37))
-            .mstrchkNm8 = Trim(CStr(strData(38)))
+            .mstrchkNm8 = Trim(strData(38))
         End With
     End Sub
     
@@ -1320,8 +1312,8 @@ Private Sub subラジオボックス定義変換処理(ByVal strData() As String
             ' 品番 keeps its limits as text. Every other field must have numeric InitFrom and InitTo
             ' for CLng.
             If intI = WGK_HINBAN Then
-                .mstrInitFrom = Trim(CStr(strData(13)))
-                .mstrInitTo = Trim(CStr(strData(14)))
+                .mstrInitFrom = Trim(strData(13))
+                .mstrInitTo = Trim(strData(14))
             Else
                 .mlngInitFrom = CLng(strData(13))
                 .mlngInitTo = CLng(strData(14))
