@@ -54,7 +54,7 @@ Namespace Frmプリント範囲
         Inherits Form
 
         Public Structure Command項目
-            Dim mstrConnand As String
+            Dim mstrCommand As String
         End Structure
 
         'チェックボックス・ラジオのグループ

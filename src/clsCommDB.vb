@@ -132,7 +132,7 @@ Namespace clsCommDB
             Return fncSEQ("KAKUDOUP_SEQ", mintKakuDoUpSEQ_999)
         End Function
 
-        Public Function pfcGetRrinrSEQ_999() As Boolean
+        Public Function pfcGetPrintSEQ_999() As Boolean
             Return fncSEQ("PRINT_SEQ", mintPrintSEQ_999)
         End Function
 

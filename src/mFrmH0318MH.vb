@@ -141,7 +141,7 @@ Public Class mFrmH0318MH
         gintIni端末 = CInt(gobjCommDB.Xml初期設定.Xml端末)
         gstrIni端末名称 = gobjCommDB.Xml初期設定.Xml端末名称
         glngIni担当者 = CLng(gobjCommDB.Xml初期設定.Xml担当者)
-        gintInt複数起動 = CInt(gobjCommDB.Xml初期設定.Xml複数起動)
+        gintIni複数起動 = CInt(gobjCommDB.Xml初期設定.Xml複数起動)
         gstrIniオラクル = gobjCommDB.Xml初期設定.Xmlオラクル
         gstrIniCSV_READ_PATH = gobjCommDB.Xml初期設定.XmlCSV_READ_PATH
         gstrIniCSV_READ_PATHLast = gobjCommDB.Xml初期設定.XmlCSV_READ_PATHLast
@@ -417,12 +417,12 @@ Public Class mFrmH0318MH
     ''' <remarks></remarks>
     Private Sub subCommand_処理()
         '
-        If gudtCommandData(1).mstrConnand = "" Then
+        If gudtCommandData(1).mstrCommand = "" Then
             ' No command argument gives processing type 0. Val also yields 0 for non-numeric text.
             gint処理タイプ = 0
         Else
             '処理タイプ
-            gint処理タイプ = CInt(Val(gudtCommandData(1).mstrConnand))
+            gint処理タイプ = CInt(Val(gudtCommandData(1).mstrCommand))
         End If
         '
     End Sub
@@ -1338,19 +1338,19 @@ Private Sub subラジオボックス定義変換処理(ByVal strData() As String
             Select Case i
                 Case 0
                     '
-                    gudtCommandData(1).mstrConnand = strData(0)
+                    gudtCommandData(1).mstrCommand = strData(0)
                 Case 1
                     '
-                    gudtCommandData(2).mstrConnand = strData(1)
+                    gudtCommandData(2).mstrCommand = strData(1)
                 Case 2
                     '
-                    gudtCommandData(3).mstrConnand = strData(2)
+                    gudtCommandData(3).mstrCommand = strData(2)
                 Case 3
                     '
-                    gudtCommandData(4).mstrConnand = strData(3)
+                    gudtCommandData(4).mstrCommand = strData(3)
                 Case 4
                     '
-                    gudtCommandData(5).mstrConnand = strData(4)
+                    gudtCommandData(5).mstrCommand = strData(4)
             End Select
         Next i
     End Sub

@@ -42,7 +42,7 @@ Public Class mFrmRptPrint
     Private Sub mFrmRptPrint_get_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
         ' Runs before every branch, so each log reads mintPrintSEQ_999 after this call.
         gobjCommDB.pfcGetSysdate()
-        gobjCommDB.pfcGetRrinrSEQ_999()
+        gobjCommDB.pfcGetPrintSEQ_999()
 
         '-------------------------------------
         ' プレビュー
